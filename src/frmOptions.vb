@@ -207,7 +207,12 @@ Public Class frmOptions
 
     Private Sub lvwFiles_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvwFiles.ItemActivate
         ' MultiSelect is off, so there is only one selected item. The file opens in its associated
-        ' program.
-        Process.Start(lvwFiles.SelectedItems(0).Tag.ToString)
+        ' program. Mono on Linux does not hand a data file on to the desktop's opener, so a refusal
+        ' passes it to xdg-open.
+        Try
+            Process.Start(lvwFiles.SelectedItems(0).Tag.ToString)
+        Catch ex As Win32Exception
+            Process.Start("xdg-open", """" & lvwFiles.SelectedItems(0).Tag.ToString & """")
+        End Try
     End Sub
 End Class

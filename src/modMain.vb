@@ -21,6 +21,16 @@ Module modMain
                 Dim arg As String = args(0).ToLower().Substring(0, 2)
                 cmd = arg
             End If
+            ' The installer's part: the first start records the program's folder and its Images
+            ' and Sounds folders as the settings that every switch reads.
+            If ReadSystemRegValue(AppRegKey, "InstallFolder") = "" Then
+                Dim installFolder As String = Application.StartupPath
+                WriteSystemRegValue(AppRegKey, "InstallFolder", installFolder)
+                WriteSystemRegValue(AppRegKey & "\Settings", "ImageFolder", System.IO.Path.Combine(installFolder, "Images"))
+                WriteSystemRegValue(AppRegKey & "\Settings", "SoundFolder", System.IO.Path.Combine(installFolder, "Sounds"))
+                System.IO.Directory.CreateDirectory(System.IO.Path.Combine(installFolder, "Images"))
+                System.IO.Directory.CreateDirectory(System.IO.Path.Combine(installFolder, "Sounds"))
+            End If
             ' Any other switch matches no case and Main returns without a form.
             Select Case cmd
 
