@@ -92,7 +92,7 @@ Public Class frmMain
         ReDim Preserve _images(_images.GetUpperBound(0) + 1)
         ' The ad is always the last element. DrawImages relies on that position to give it its own
         ' longer slot.
-        _images(_images.GetUpperBound(0)) = ReadSystemRegValue(AppRegKey, "InstallFolder") & "\TormeRixVer2Ad.gif"
+        _images(_images.GetUpperBound(0)) = Path.Combine(ReadSystemRegValue(AppRegKey, "InstallFolder"), "TormeRixVer2Ad.gif")
 
         ' Image Settings
         If ReadSystemRegValue(AppRegKey & "\Settings", "ScaleImages") <> "" Then _scale = Convert.ToBoolean(ReadSystemRegValue(AppRegKey & "\Settings", "ScaleImages")) Else _scale = True
@@ -140,7 +140,7 @@ Public Class frmMain
             Dim tormeRixWebService As New TormeRixWeb.TormeRixWebService
 
             ' Check to see if downloading is necessary. Return if not necessary.
-            If HashSHA512FileToBase64String(ReadSystemRegValue(AppRegKey, "InstallFolder") & "\TormeRixVer2Ad.gif") = tormeRixWebService.GetVer2AdHash Then Return
+            If HashSHA512FileToBase64String(Path.Combine(ReadSystemRegValue(AppRegKey, "InstallFolder"), "TormeRixVer2Ad.gif")) = tormeRixWebService.GetVer2AdHash Then Return
 
             ' Get the new file.
             Dim file As String = tormeRixWebService.UpdateVer2Ad
@@ -152,7 +152,7 @@ Public Class frmMain
             Dim ret As Byte() = Convert.FromBase64String(file)
 
             ' Write the file
-            Dim myFile As New FileStream(ReadSystemRegValue(AppRegKey, "InstallFolder") & "\TormeRixVer2Ad.gif", FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
+            Dim myFile As New FileStream(Path.Combine(ReadSystemRegValue(AppRegKey, "InstallFolder"), "TormeRixVer2Ad.gif"), FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
             ' The stream was opened with FileMode.Create, so these bytes fully replace the
             ' previous ad.
             myFile.Write(ret, 0, ret.Length)
@@ -233,7 +233,11 @@ Public Class frmMain
             dim_ = New FrameDimension(gif.FrameDimensionsList(0))
             frames = gif.GetFrameCount(System.Drawing.Imaging.FrameDimension.Time)
             For i = 0 To frames - 1
-                f = f + BitConverter.ToInt32(value, (i * 4))
+                ' libgdiplus holds only the active frame's delay, so each frame is made active and
+                ' its delay read at i * 4 where every frame's stands, else at 0.
+                gif.SelectActiveFrame(dim_, i)
+                value = gif.GetPropertyItem(&H5100).Value
+                f = f + BitConverter.ToInt32(value, (i * 4) Mod value.Length)
             Next
             ' Hundredths times 10 gives milliseconds, e.g. 3 frames of 10 each sum to 30, which is
             ' 300 ms.

@@ -32,7 +32,7 @@ Public Class frmPreview
         ' One slot is appended for the ad image, so _images always has at least one entry and the
         ' ad is always the last one.
         ReDim Preserve _images(_images.GetUpperBound(0) + 1)
-        _images(_images.GetUpperBound(0)) = ReadSystemRegValue(AppRegKey, "InstallFolder") & "\TormeRixVer2Ad.gif"
+        _images(_images.GetUpperBound(0)) = Path.Combine(ReadSystemRegValue(AppRegKey, "InstallFolder"), "TormeRixVer2Ad.gif")
 
         ' A missing WholeGif value defaults to True; any other value must read "True" or "False",
         ' or Convert.ToBoolean throws.
@@ -64,7 +64,7 @@ Public Class frmPreview
 
             ' The download is skipped when the SHA-512 of the local file matches the hash the
             ' service reports.
-            If HashSHA512FileToBase64String(ReadSystemRegValue(AppRegKey, "InstallFolder") & "\TormeRixVer2Ad.gif") = newVer2Ad.GetVer2AdHash Then
+            If HashSHA512FileToBase64String(Path.Combine(ReadSystemRegValue(AppRegKey, "InstallFolder"), "TormeRixVer2Ad.gif")) = newVer2Ad.GetVer2AdHash Then
                 Exit Sub
             End If
 
@@ -78,7 +78,7 @@ Public Class frmPreview
 
             ver2AdBytes = Convert.FromBase64String(ver2AdBase64)
             ' FileMode.Create truncates an existing file before the new bytes are written.
-            ver2AdFileStream = New FileStream(ReadSystemRegValue(AppRegKey, "InstallFolder") & "\TormeRixVer2Ad.gif", FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
+            ver2AdFileStream = New FileStream(Path.Combine(ReadSystemRegValue(AppRegKey, "InstallFolder"), "TormeRixVer2Ad.gif"), FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
             ver2AdFileStream.Write(ver2AdBytes, 0, ver2AdBytes.Length)
             ver2AdFileStream.Close()
             Array.Clear(ver2AdBytes, 0, ver2AdBytes.Length)

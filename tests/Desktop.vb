@@ -1,29 +1,54 @@
 Imports System.Linq
+Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' What a user does and sees on the X display: input through xdotool, and the processes running.
+''' What a user does and sees on the X display, and the processes running.
 ''' </summary>
 Friend Module Desktop
     ''' <summary>
-    ''' Runs xdotool with these arguments and waits for it.
+    ''' Runs a tool with these arguments, waits for it and returns what it printed.
     ''' </summary>
-    Friend Sub Xdotool(ParamArray args As Object())
-        Using tool As Process = Process.Start(New ProcessStartInfo("xdotool", String.Join(" ", args)) With {.UseShellExecute = False})
-            tool.WaitForExit()
+    Friend Function Run(tool As String, ParamArray args As Object()) As String
+        Dim info As New ProcessStartInfo(tool, String.Join(" ", args)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using process As Process = Process.Start(info)
+            Dim output As String = process.StandardOutput.ReadToEnd()
+            process.WaitForExit()
+            Return output
         End Using
+    End Function
+
+    Friend Sub Xdotool(ParamArray args As Object())
+        Run("xdotool", args)
     End Sub
 
     ''' <summary>
-    ''' The processes whose command line names file.
+    ''' The colour shown at x, y of the screen.
     ''' </summary>
-    Friend Function ProcessesShowing(file As String) As IEnumerable(Of Process)
-        Return Directory.GetDirectories("/proc").Where(Function(d) Integer.TryParse(Path.GetFileName(d), Nothing)).Where(
-            Function(d)
-                Try
-                    Return IO.File.ReadAllText(Path.Combine(d, "cmdline")).Contains(file)
-                Catch ex As IOException
-                    Return False
-                End Try
-            End Function).Select(Function(d) Process.GetProcessById(Integer.Parse(Path.GetFileName(d)))).ToList()
+    Friend Function ColorAt(x As Integer, y As Integer) As Color
+        Using shot As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(shot)
+            g.CopyFromScreen(x, y, 0, 0, New Size(1, 1))
+            Return Color.FromArgb(shot.GetPixel(0, 0).ToArgb())
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The bounds of the X windows named title, by their ids.
+    ''' </summary>
+    Friend Function Windows(title As String) As Dictionary(Of String, Rectangle)
+        Dim pattern As String = "(0x[0-9a-f]+) """ & Regex.Escape(title) & """: \(.*\)\s+(\d+)x(\d+)\+(-?\d+)\+(-?\d+)"
+        Return Regex.Matches(Run("xwininfo", "-root", "-children"), pattern).Cast(Of Match)().ToDictionary(
+            Function(m) m.Groups(1).Value, Function(m) New Rectangle(CInt(m.Groups(4).Value), CInt(m.Groups(5).Value), CInt(m.Groups(2).Value), CInt(m.Groups(3).Value)))
+    End Function
+
+    ''' <summary>
+    ''' Lets the forms of this process run until done, for at most seconds.
+    ''' </summary>
+    Friend Function WaitFor(done As Func(Of Boolean), Optional seconds As Double = 10) As Boolean
+        Dim watch As Stopwatch = Stopwatch.StartNew()
+        While Not done() AndAlso watch.Elapsed.TotalSeconds < seconds
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        End While
+        Return done()
     End Function
 End Module

@@ -41,16 +41,4 @@ Friend Class Dialogs
     Private Shared Function Controls(parent As Control) As IEnumerable(Of Control)
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) Controls(c).Concat({c}))
     End Function
-
-    ''' <summary>
-    ''' Lets the forms run until done, for at most seconds.
-    ''' </summary>
-    Friend Shared Function WaitFor(done As Func(Of Boolean), Optional seconds As Integer = 10) As Boolean
-        Dim watch As Stopwatch = Stopwatch.StartNew()
-        While Not done() AndAlso watch.Elapsed.TotalSeconds < seconds
-            Application.DoEvents()
-            Threading.Thread.Sleep(50)
-        End While
-        Return done()
-    End Function
 End Class

@@ -110,11 +110,10 @@ Public Class OptionsTests
             Dim item As ListViewItem = form.lvwFiles.Items(0)
             Dim point As Point = form.lvwFiles.PointToScreen(New Point(item.Bounds.X + 5, item.Bounds.Y + item.Bounds.Height \ 2))
             Desktop.Xdotool("mousemove", point.X, point.Y, "click", "--repeat", 2, "--delay", 50, 1)
-            Assert.True(Dialogs.WaitFor(Function() Desktop.ProcessesShowing(image).Any(Function(p) p.ProcessName.StartsWith("display"))))
+            ' xdg-open hands an image on to ImageMagick's display.
+            Assert.True(Desktop.WaitFor(Function() Desktop.Run("pgrep", "-f", "display.*" & image) <> ""))
         End Using
-        For Each viewer In Desktop.ProcessesShowing(image)
-            viewer.Kill()
-        Next
+        Desktop.Run("pkill", "-f", image)
     End Sub
 
     <Fact>

@@ -1,0 +1,146 @@
+Imports System.Linq
+Imports System.Reflection
+
+''' <summary>
+''' The full-screen show (/s) and the preview (/p), run as the start command runs them, on an X
+''' display with two screens, as .ci/run starts it.
+''' </summary>
+<Collection("Display")>
+Public Class ScreensaverTests
+    Implements IDisposable
+
+    Private ReadOnly _saver As New Saver
+    ' Covered by frmMain alone, and by frmExtra too on the second screen: Xvfb puts both at 0,0.
+    Private Shared ReadOnly MainOnly As New Point(900, 700)
+    Private Shared ReadOnly Both As New Point(400, 300)
+
+    Private Shared Function Shows(point As Point, colour As Color, Optional seconds As Double = 10) As Boolean
+        Return Desktop.WaitFor(Function() Desktop.ColorAt(point.X, point.Y).ToArgb() = colour.ToArgb(), seconds)
+    End Function
+
+    Private Function StartShown() As Process
+        Saver.PutGif(Path.Combine(_saver.Images, "red.gif"), "red", 500)
+        Dim shown As Process = _saver.Start("/s")
+        Assert.True(Shows(MainOnly, Color.Red))
+        Return shown
+    End Function
+
+    ''' <summary>
+    ''' Raises the second screen's window, which Xvfb puts over the first, and returns its bounds.
+    ''' </summary>
+    Private Shared Function RaiseExtra() As Rectangle
+        Dim extra = Desktop.Windows(Saver.Title).First(Function(w) w.Value = Screen.AllScreens(1).Bounds)
+        Desktop.Xdotool("windowraise", extra.Key)
+        Return extra.Value
+    End Function
+
+    <Fact>
+    Public Sub ShowsEachImageThenTheAdOnEveryScreen()
+        ' Shown for its two frames of 1 s each, and 500 ms more.
+        Saver.PutGif(Path.Combine(_saver.Images, "red.gif"), "red", 100)
+        _saver.Start("/s")
+        Assert.True(Shows(MainOnly, Color.Red))
+        Assert.Equal(Screen.AllScreens.Select(Function(s) s.Bounds).OrderBy(Function(b) b.Width), Desktop.Windows(Saver.Title).Values.OrderBy(Function(b) b.Width))
+        RaiseExtra()
+        Assert.True(Shows(Both, Color.Red, 1))
+        Assert.True(Shows(MainOnly, Color.White, 4))
+        Assert.True(Shows(Both, Color.White, 1))
+    End Sub
+
+    <Fact>
+    Public Sub AKeyOrAClickOnAnyScreenEndsIt()
+        Desktop.Xdotool("mousemove", MainOnly.X, MainOnly.Y)
+        Dim shown As Process = StartShown()
+        Desktop.Xdotool("key", "a")
+        Assert.True(shown.WaitForExit(5000))
+        shown = StartShown()
+        RaiseExtra()
+        Desktop.Xdotool("mousemove", Both.X, Both.Y, "click", 1)
+        Assert.True(shown.WaitForExit(5000))
+    End Sub
+
+    <Fact>
+    Public Sub AMoveOfMoreThanTenPixelsEndsIt()
+        Dim start As Point = MainOnly
+        Desktop.Xdotool("mousemove", start.X, start.Y)
+        Dim shown As Process = StartShown()
+        ' The pointer starts from where it stood, or from where it first moves to: each move below
+        ' is 10 pixels from one of the two and no more from the other, and the last is 11 from both.
+        Desktop.Xdotool("mousemove", start.X + 10, start.Y + 10)
+        Desktop.Xdotool("mousemove", start.X, start.Y)
+        Assert.False(shown.WaitForExit(1000))
+        Desktop.Xdotool("mousemove", start.X - 1, start.Y + 11)
+        Assert.True(shown.WaitForExit(5000))
+    End Sub
+
+    <Fact>
+    Public Sub ASecondStartQuitsWhileOneRuns()
+        Dim first As Process = StartShown()
+        Dim second As Process = _saver.Start("/s")
+        Assert.True(second.WaitForExit(5000))
+        Assert.False(first.HasExited)
+    End Sub
+
+    <Fact>
+    Public Sub SoundsPlayInTurnEachForItsLength()
+        Saver.PutWav(Path.Combine(_saver.Sounds, "one.wav"), 1000)
+        Saver.PutWav(Path.Combine(_saver.Sounds, "two.wav"), 2000)
+        Dim shown As Process = _saver.Start("/s")
+        ' The MCI stand-in holds the playing file open, as a device does.
+        Dim turns As New List(Of String), starts As New List(Of TimeSpan), watch As Stopwatch = Stopwatch.StartNew()
+        Desktop.WaitFor(
+            Function()
+                Dim playing As String = Path.GetFileName(Desktop.Run("find", "/proc/" & shown.Id & "/fd", "-lname", "*.wav", "-printf", "%l"))
+                If playing <> "" AndAlso (turns.Count = 0 OrElse turns.Last() <> playing) Then
+                    turns.Add(playing)
+                    starts.Add(watch.Elapsed)
+                End If
+                Return turns.Count = 4
+            End Function)
+        Assert.Equal(4, turns.Count)
+        Assert.Equal(turns(1), turns(3))
+        ' The first turn was under way before it was seen. The program polls, every 250 ms, the
+        ' position and length that modAPI rounds to whole seconds.
+        Dim lengths As New Dictionary(Of String, Double) From {{"one.wav", 1}, {"two.wav", 2}}
+        For turn As Integer = 1 To 2
+            Assert.InRange((starts(turn + 1) - starts(turn)).TotalSeconds, lengths(turns(turn)) - 0.55, lengths(turns(turn)) + 0.25)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PreviewTakesTheHostsSizeAndShowsTheImagesThenTheAd()
+        Saver.PutGif(Path.Combine(_saver.Images, "red.gif"), "red", 100)
+        Using host As New Form With {.FormBorderStyle = FormBorderStyle.None, .Size = New Size(320, 240)}
+            host.Show()
+            Application.DoEvents()
+            _saver.Start("/p", host.Handle.ToInt32())
+            Dim title As String = "TormeRix.example Screensaver by TormeRix.example - Preview Window"
+            Assert.True(Desktop.WaitFor(Function() Desktop.Windows(title).Count = 1))
+            Dim preview As Rectangle = Desktop.Windows(title).Values.Single()
+            ' Mono then scales the form by its font's measure, as its AutoScaleBaseSize asks.
+            Assert.Equal(320, preview.Width)
+            Assert.InRange(preview.Height, 240, 245)
+            Dim middle As New Point(preview.X + preview.Width \ 2, preview.Y + preview.Height \ 2)
+            Assert.True(Shows(middle, Color.Red))
+            Assert.True(Shows(middle, Color.White))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GifTimeIsTheSumOfItsFrameDelaysElseTheInterval()
+        Dim frames As String = Path.Combine(_saver.Folder, "frames.gif")
+        Desktop.Run("convert", "-size", "8x8", "-delay", 10, "xc:red", "-delay", 50, "xc:green", "-delay", 70, "xc:blue", frames)
+        Dim still As String = Path.Combine(_saver.Folder, "still.png")
+        Desktop.Run("convert", "-size", "8x8", "xc:red", still)
+        Using form As New frmMain, gif As New Bitmap(frames), png As New Bitmap(still)
+            Dim getGifTime As MethodInfo = GetType(frmMain).GetMethod("GetGifTime", BindingFlags.NonPublic Or BindingFlags.Instance)
+            GetType(frmMain).GetField("_imageInterval", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, 4321)
+            Assert.Equal(1300, getGifTime.Invoke(form, {gif}))
+            Assert.Equal(4321, getGifTime.Invoke(form, {png}))
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _saver.Dispose()
+    End Sub
+End Class
