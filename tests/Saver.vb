@@ -7,7 +7,7 @@ Imports System.Linq
 Friend Class Saver
     Implements IDisposable
 
-    Private Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
+    Friend Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
     Private Shared ReadOnly Built As String = Path.Combine(Root, "src", "bin", New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory).Parent.Name, "net48")
     Private ReadOnly _started As New List(Of Process)
 
@@ -24,6 +24,18 @@ Friend Class Saver
         For Each file In Directory.GetFiles(Built)
             IO.File.Copy(file, Path.Combine(Folder, Path.GetFileName(file)))
         Next
+        ' The ad and the config file as the build leaves them, whatever a start has made of them since.
+        IO.File.Copy(Path.Combine(Root, "src", "TormeRixVer2Ad.gif"), Path.Combine(Folder, "TormeRixVer2Ad.gif"), True)
+        IO.File.Copy(Path.Combine(Folder, "TormeRixScreensaver.exe.config"), Path.Combine(Folder, "TormeRixScreensaver.scr.config"), True)
+    End Sub
+
+    ''' <summary>
+    ''' Points the copy's ad service client at url through its config file, as the start command does.
+    ''' </summary>
+    Friend Sub PointAdServiceAt(url As String)
+        Dim config As String = IO.File.ReadAllText(Path.Combine(Folder, "TormeRixScreensaver.exe.config"))
+        IO.File.WriteAllText(Path.Combine(Folder, "TormeRixScreensaver.scr.config"), config.Replace("</configuration>",
+            "<appSettings><add key=""TormeRixWeb.TormeRixWebService"" value=""" & url & """ /></appSettings></configuration>"))
     End Sub
 
     Friend Function Start(ParamArray args As Object()) As Process

@@ -22,9 +22,14 @@ Namespace TormeRixWeb
         
         Public Sub New()
             MyBase.New
-            ' This is the default endpoint. It can be changed by setting Url before any call is
-            ' made.
-            Me.Url = "https://www.photoshow.example/WebService/ScreensaverWebService.asmx"
+            ' The config file's appSettings key "TormeRixWeb.TormeRixWebService" names the endpoint
+            ' where it is set; else this is the default. Url can also be set before any call.
+            Dim urlSetting As String = System.Configuration.ConfigurationManager.AppSettings("TormeRixWeb.TormeRixWebService")
+            If (Not (urlSetting) Is Nothing) Then
+                Me.Url = urlSetting
+            Else
+                Me.Url = "https://www.photoshow.example/WebService/ScreensaverWebService.asmx"
+            End If
         End Sub
         
         ''' <summary>
