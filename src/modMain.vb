@@ -26,10 +26,8 @@ Module modMain
             If ReadSystemRegValue(AppRegKey, "InstallFolder") = "" Then
                 Dim installFolder As String = Application.StartupPath
                 WriteSystemRegValue(AppRegKey, "InstallFolder", installFolder)
-                WriteSystemRegValue(AppRegKey & "\Settings", "ImageFolder", System.IO.Path.Combine(installFolder, "Images"))
-                WriteSystemRegValue(AppRegKey & "\Settings", "SoundFolder", System.IO.Path.Combine(installFolder, "Sounds"))
-                System.IO.Directory.CreateDirectory(System.IO.Path.Combine(installFolder, "Images"))
-                System.IO.Directory.CreateDirectory(System.IO.Path.Combine(installFolder, "Sounds"))
+                WriteSystemRegValue(AppRegKey & "\Settings", "ImageFolder", System.IO.Directory.CreateDirectory(System.IO.Path.Combine(installFolder, "Images")).FullName)
+                WriteSystemRegValue(AppRegKey & "\Settings", "SoundFolder", System.IO.Directory.CreateDirectory(System.IO.Path.Combine(installFolder, "Sounds")).FullName)
             End If
             ' Any other switch matches no case and Main returns without a form.
             Select Case cmd

@@ -36,7 +36,7 @@ static int extension_index(const char *path)
     return extension_count++;
 }
 
-long SHGetFileInfo(const char *path, int attributes, SHFILEINFO *info, int size, int flags)
+int SHGetFileInfo(const char *path, int attributes, SHFILEINFO *info, int size, int flags)
 {
     (void)attributes;
     (void)size;

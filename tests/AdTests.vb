@@ -6,7 +6,6 @@ Imports System.Net.Sockets
 ''' The ad update of /s, against the ad service stand-in, with the program's config file pointing
 ''' at it as the start command does.
 ''' </summary>
-<Collection("Display")>
 Public Class AdTests
     Implements IDisposable
 

@@ -3,7 +3,6 @@ Imports Microsoft.Win32
 ''' <summary>
 ''' modMain's first start, which records what the installer would.
 ''' </summary>
-<Collection("Display")>
 Public Class MainTests
     <Fact>
     Public Sub FirstStartRecordsTheProgramsFolders()

@@ -3,7 +3,6 @@ Imports System.Linq
 ''' <summary>
 ''' The settings dialog (/c), as modMain creates it, on a throwaway install.
 ''' </summary>
-<Collection("Display")>
 Public Class OptionsTests
     Private ReadOnly _install As New Install
 
@@ -117,8 +116,12 @@ Public Class OptionsTests
     End Sub
 
     <Fact>
-    Public Sub ImageSettingsAreStoredAndReadBack()
+    Public Sub ImageSettingsStartAtTheirDefaultsAndAreStoredAndReadBack()
         Using form As frmOptions = Open()
+            Assert.Equal(5D, form.nudSeconds.Value)
+            Assert.Equal("5000", ReadSystemRegValue(AppRegKey & "\Settings", "ImageInterval"))
+            Assert.True(form.chkScaleImages.Checked)
+            Assert.True(form.rbnWholeGif.Checked)
             form.nudSeconds.Value = 7
             form.chkScaleImages.Checked = False
             form.rbnDefaultTime.Checked = True
@@ -148,15 +151,5 @@ Public Class OptionsTests
             Assert.True(form.rbnWholeGif.Checked)
             Assert.Equal("True", ReadSystemRegValue(AppRegKey & "\Settings", "WholeGif"))
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub DefaultsAreShownAndStoredWhenNothingIsSet()
-        Using form As frmOptions = Open()
-            Assert.Equal(5D, form.nudSeconds.Value)
-            Assert.True(form.chkScaleImages.Checked)
-            Assert.True(form.rbnWholeGif.Checked)
-        End Using
-        Assert.Equal("5000", ReadSystemRegValue(AppRegKey & "\Settings", "ImageInterval"))
     End Sub
 End Class

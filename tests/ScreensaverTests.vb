@@ -5,7 +5,6 @@ Imports System.Reflection
 ''' The full-screen show (/s) and the preview (/p), run as the start command runs them, on an X
 ''' display with two screens, as .ci/run starts it.
 ''' </summary>
-<Collection("Display")>
 Public Class ScreensaverTests
     Implements IDisposable
 
