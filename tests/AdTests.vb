@@ -13,7 +13,6 @@ Public Class AdTests
     Private ReadOnly _ad As String = Path.Combine(_saver.Folder, "TormeRixVer2Ad.gif")
     Private ReadOnly _calls As New List(Of String)
     Private _service As Process
-    Private Shared ReadOnly MainOnly As New Point(900, 700)
 
     Public Sub New()
         ' Shown for its two frames of 1 s each and 500 ms more; then the ad.
@@ -54,18 +53,14 @@ Public Class AdTests
         End SyncLock
     End Function
 
-    Private Shared Function Shows(colour As Color, Optional seconds As Double = 10) As Boolean
-        Return Desktop.WaitFor(Function() Desktop.ColorAt(MainOnly.X, MainOnly.Y).ToArgb() = colour.ToArgb(), seconds)
-    End Function
-
     <Fact>
     Public Sub TheServedAdReplacesTheLocalOneAndShowsLast()
         Dim served As String = Path.Combine(_saver.Folder, "served.gif")
         Desktop.Run("convert", "-size", "64x48", "xc:blue", served)
         Serve(served)
         _saver.Start("/s")
-        Assert.True(Shows(Color.Red))
-        Assert.True(Shows(Color.Blue, 4))
+        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.Red))
+        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.Blue, 4))
         Assert.Equal(File.ReadAllBytes(served), File.ReadAllBytes(_ad))
         Assert.Equal({"GetVer2AdHash", "UpdateVer2Ad"}, Calls().Skip(1))
     End Sub
@@ -77,8 +72,8 @@ Public Class AdTests
         Dim written As Date = File.GetLastWriteTimeUtc(_ad)
         Serve(served)
         _saver.Start("/s")
-        Assert.True(Shows(Color.Red))
-        Assert.True(Shows(Color.White, 4))
+        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.Red))
+        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.White, 4))
         Assert.Equal({"GetVer2AdHash"}, Calls().Skip(1))
         Assert.Equal(written, File.GetLastWriteTimeUtc(_ad))
     End Sub
@@ -89,8 +84,8 @@ Public Class AdTests
         Dim written As Date = File.GetLastWriteTimeUtc(_ad)
         _saver.PointAdServiceAt(Url(FreePort()))
         _saver.Start("/s")
-        Assert.True(Shows(Color.Red))
-        Assert.True(Shows(Color.White, 4))
+        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.Red))
+        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.White, 4))
         Assert.Equal(before, File.ReadAllBytes(_ad))
         Assert.Equal(written, File.GetLastWriteTimeUtc(_ad))
     End Sub

@@ -32,6 +32,13 @@ Friend Module Desktop
     End Function
 
     ''' <summary>
+    ''' Whether the screen comes to show colour at point within seconds.
+    ''' </summary>
+    Friend Function Shows(point As Point, colour As Color, Optional seconds As Double = 10) As Boolean
+        Return WaitFor(Function() ColorAt(point.X, point.Y).ToArgb() = colour.ToArgb(), seconds)
+    End Function
+
+    ''' <summary>
     ''' The bounds of the X windows named title, by their ids.
     ''' </summary>
     Friend Function Windows(title As String) As Dictionary(Of String, Rectangle)

@@ -10,17 +10,13 @@ Public Class ScreensaverTests
 
     Private ReadOnly _saver As New Saver
     ' Covered by frmMain alone, and by frmExtra too on the second screen: Xvfb puts both at 0,0.
-    Private Shared ReadOnly MainOnly As New Point(900, 700)
+    Friend Shared ReadOnly MainOnly As New Point(900, 700)
     Private Shared ReadOnly Both As New Point(400, 300)
-
-    Private Shared Function Shows(point As Point, colour As Color, Optional seconds As Double = 10) As Boolean
-        Return Desktop.WaitFor(Function() Desktop.ColorAt(point.X, point.Y).ToArgb() = colour.ToArgb(), seconds)
-    End Function
 
     Private Function StartShown() As Process
         Saver.PutGif(Path.Combine(_saver.Images, "red.gif"), "red", 500)
         Dim shown As Process = _saver.Start("/s")
-        Assert.True(Shows(MainOnly, Color.Red))
+        Assert.True(Desktop.Shows(MainOnly, Color.Red))
         Return shown
     End Function
 
@@ -38,12 +34,12 @@ Public Class ScreensaverTests
         ' Shown for its two frames of 1 s each, and 500 ms more.
         Saver.PutGif(Path.Combine(_saver.Images, "red.gif"), "red", 100)
         _saver.Start("/s")
-        Assert.True(Shows(MainOnly, Color.Red))
+        Assert.True(Desktop.Shows(MainOnly, Color.Red))
         Assert.Equal(Screen.AllScreens.Select(Function(s) s.Bounds).OrderBy(Function(b) b.Width), Desktop.Windows(Saver.Title).Values.OrderBy(Function(b) b.Width))
         RaiseExtra()
-        Assert.True(Shows(Both, Color.Red, 1))
-        Assert.True(Shows(MainOnly, Color.White, 4))
-        Assert.True(Shows(Both, Color.White, 1))
+        Assert.True(Desktop.Shows(Both, Color.Red, 1))
+        Assert.True(Desktop.Shows(MainOnly, Color.White, 4))
+        Assert.True(Desktop.Shows(Both, Color.White, 1))
     End Sub
 
     <Fact>
@@ -120,8 +116,8 @@ Public Class ScreensaverTests
             Assert.Equal(320, preview.Width)
             Assert.InRange(preview.Height, 240, 245)
             Dim middle As New Point(preview.X + preview.Width \ 2, preview.Y + preview.Height \ 2)
-            Assert.True(Shows(middle, Color.Red))
-            Assert.True(Shows(middle, Color.White))
+            Assert.True(Desktop.Shows(middle, Color.Red))
+            Assert.True(Desktop.Shows(middle, Color.White))
         End Using
     End Sub
 
