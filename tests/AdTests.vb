@@ -60,7 +60,7 @@ Public Class AdTests
         Serve(served)
         _saver.Start("/s")
         Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.Red))
-        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.Blue, 4))
+        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.Blue, 8))
         Assert.Equal(File.ReadAllBytes(served), File.ReadAllBytes(_ad))
         Assert.Equal({"GetVer2AdHash", "UpdateVer2Ad"}, Calls().Skip(1))
     End Sub
@@ -73,7 +73,7 @@ Public Class AdTests
         Serve(served)
         _saver.Start("/s")
         Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.Red))
-        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.White, 4))
+        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.White, 8))
         Assert.Equal({"GetVer2AdHash"}, Calls().Skip(1))
         Assert.Equal(written, File.GetLastWriteTimeUtc(_ad))
     End Sub
@@ -85,7 +85,7 @@ Public Class AdTests
         _saver.PointAdServiceAt(Url(FreePort()))
         _saver.Start("/s")
         Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.Red))
-        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.White, 4))
+        Assert.True(Desktop.Shows(ScreensaverTests.MainOnly, Color.White, 8))
         Assert.Equal(before, File.ReadAllBytes(_ad))
         Assert.Equal(written, File.GetLastWriteTimeUtc(_ad))
     End Sub

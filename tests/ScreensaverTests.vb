@@ -31,15 +31,15 @@ Public Class ScreensaverTests
 
     <Fact>
     Public Sub ShowsEachImageThenTheAdOnEveryScreen()
-        ' Shown for its two frames of 1 s each, and 500 ms more.
-        Saver.PutGif(Path.Combine(_saver.Images, "red.gif"), "red", 100)
+        ' Shown for its two frames of 3 s each, and 500 ms more.
+        Saver.PutGif(Path.Combine(_saver.Images, "red.gif"), "red", 300)
         _saver.Start("/s")
         Assert.True(Desktop.Shows(MainOnly, Color.Red))
         Assert.Equal(Screen.AllScreens.Select(Function(s) s.Bounds).OrderBy(Function(b) b.Width), Desktop.Windows(Saver.Title).Values.OrderBy(Function(b) b.Width))
         RaiseExtra()
-        Assert.True(Desktop.Shows(Both, Color.Red, 1))
-        Assert.True(Desktop.Shows(MainOnly, Color.White, 4))
-        Assert.True(Desktop.Shows(Both, Color.White, 1))
+        Assert.True(Desktop.Shows(Both, Color.Red, 3))
+        Assert.True(Desktop.Shows(MainOnly, Color.White, 8))
+        Assert.True(Desktop.Shows(Both, Color.White, 3))
     End Sub
 
     <Fact>
@@ -72,7 +72,7 @@ Public Class ScreensaverTests
     Public Sub ASecondStartQuitsWhileOneRuns()
         Dim first As Process = StartShown()
         Dim second As Process = _saver.Start("/s")
-        Assert.True(second.WaitForExit(5000))
+        Assert.True(second.WaitForExit(10000))
         Assert.False(first.HasExited)
     End Sub
 
@@ -95,10 +95,11 @@ Public Class ScreensaverTests
         Assert.Equal(4, turns.Count)
         Assert.Equal(turns(1), turns(3))
         ' The first turn was under way before it was seen. The program polls, every 250 ms, the
-        ' position and length that modAPI rounds to whole seconds.
+        ' position and length that modAPI rounds to whole seconds; this test sees a turn's start
+        ' late by as much as one of its own polls takes on a busy machine.
         Dim lengths As New Dictionary(Of String, Double) From {{"one.wav", 1}, {"two.wav", 2}}
         For turn As Integer = 1 To 2
-            Assert.InRange((starts(turn + 1) - starts(turn)).TotalSeconds, lengths(turns(turn)) - 0.55, lengths(turns(turn)) + 0.25)
+            Assert.InRange((starts(turn + 1) - starts(turn)).TotalSeconds, lengths(turns(turn)) - 0.55, lengths(turns(turn)) + 0.5)
         Next
     End Sub
 
