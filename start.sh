@@ -1,8 +1,8 @@
 #!/bin/bash
 # Starts the screensaver as Windows does, with its switch: /s (or none), /c, or /p HWND. The ad
-# service stand-in serves AD_GIF (else a blank ad of its own) on 127.0.0.1:AD_PORT (else 8731), and
-# the program's config file points the ad service's client at it.
-ad=$(realpath "${AD_GIF:-$(dirname "$0")/stubs/AdService/BlankAd.gif}")
+# service stand-in serves AD_GIF (else the blank ad that the build ships) on 127.0.0.1:AD_PORT
+# (else 8731), and the program's config file points the ad service's client at it.
+ad=$(realpath "${AD_GIF:-$(dirname "$0")/src/TormeRixVer2Ad.gif}")
 cd "$(dirname "$0")"
 program=src/bin/Debug/net48/TormeRixScreensaver
 port=${AD_PORT:-8731}
