@@ -169,6 +169,7 @@ Module modFileIcons
                 'Setup ImageList
                 SendMessage(ListViewHandle, LVM_SETIMAGELIST, 1, lResult(1))
             End If
+            DestroyIcon(tFileInfo.hIcon)
             Return True
         Catch
             Return False
@@ -199,6 +200,7 @@ Module modFileIcons
                 'Setup ImageList
                 SendMessage(TreeViewHandle, TVM_SETIMAGELIST, 0, lResult(0))
             End If
+            DestroyIcon(tFileInfo.hIcon)
             Return True
         Catch
             Return False

@@ -42,6 +42,7 @@ Module modRegistry
         Catch
             Return False
         Finally
+            If userKey IsNot Nothing Then userKey.Close()
             userKey = Nothing
             reg = Nothing
         End Try
@@ -59,6 +60,7 @@ Module modRegistry
         Catch
             Return ""
         Finally
+            If userKey IsNot Nothing Then userKey.Close()
             userKey = Nothing
             reg = Nothing
         End Try
@@ -78,6 +80,7 @@ Module modRegistry
         Catch
             Return False
         Finally
+            If systemKey IsNot Nothing Then systemKey.Close()
             systemKey = Nothing
             reg = Nothing
         End Try
@@ -93,6 +96,7 @@ Module modRegistry
         Catch
             Return ""
         Finally
+            If systemKey IsNot Nothing Then systemKey.Close()
             systemKey = Nothing
             reg = Nothing
         End Try
