@@ -121,8 +121,8 @@ Public Class frmPreview
             Dim i As Integer
             For i = 0 To _sounds.Length - 1
                 PlaySound(_sounds(i))
-                ' Position and length are whole seconds, polled every 250 ms; both read 0 on
-                ' error, which ends the wait.
+                ' Position and length are in ms, polled every 250 ms; both read 0 on error,
+                ' which ends the wait.
                 While GetSoundPosition() < GetSoundLength()
                     Thread.Sleep(250)
                 End While

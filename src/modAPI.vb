@@ -61,9 +61,8 @@ Friend Module modAPI
         Try
             Dim sBuffer As New StringBuilder(260)
             i = mciSendStringA("status TheFile position", sBuffer, sBuffer.Capacity, 0)
-            ' Converts ms to seconds, rounded to the nearest value, with .5 going to even: 2500
-            ' gives 2 and 2600 gives 3. A reply that is not a number returns 0.
-            Return Convert.ToInt32(Convert.ToInt32(sBuffer.ToString) / 1000)
+            ' In ms, as the time format is set. A reply that is not a number returns 0.
+            Return Convert.ToInt32(sBuffer.ToString)
         Catch
             Return 0
         End Try
@@ -73,9 +72,8 @@ Friend Module modAPI
         Try
             Dim sBuffer As New StringBuilder(260)
             i = mciSendStringA("status TheFile length", sBuffer, sBuffer.Capacity, 0)
-            ' Same rounding as the position, so a 3400 ms file reports 3 and the play loop ends
-            ' once the position reads 2600 ms.
-            Return Convert.ToInt32(Convert.ToInt32(sBuffer.ToString) / 1000)
+            ' In ms, like the position, so the play loop ends once the whole file has played.
+            Return Convert.ToInt32(sBuffer.ToString)
         Catch
             Return 0
         End Try

@@ -79,7 +79,7 @@ Public Class ScreensaverTests
     <Fact>
     Public Sub SoundsPlayInTurnEachForItsLength()
         Saver.PutWav(Path.Combine(_saver.Sounds, "one.wav"), 1000)
-        Saver.PutWav(Path.Combine(_saver.Sounds, "two.wav"), 2000)
+        Saver.PutWav(Path.Combine(_saver.Sounds, "two.wav"), 2400)
         Dim shown As Process = _saver.Start("/s")
         ' The MCI stand-in holds the playing file open, as a device does.
         Dim turns As New List(Of String), starts As New List(Of TimeSpan), watch As Stopwatch = Stopwatch.StartNew()
@@ -94,10 +94,10 @@ Public Class ScreensaverTests
             End Function)
         Assert.Equal(4, turns.Count)
         Assert.Equal(turns(1), turns(3))
-        ' The first turn was under way before it was seen. The program polls, every 250 ms, the
-        ' position and length that modAPI rounds to whole seconds; this test sees a turn's start
-        ' late by as much as one of its own polls takes on a busy machine.
-        Dim lengths As New Dictionary(Of String, Double) From {{"one.wav", 1}, {"two.wav", 2}}
+        ' The first turn was under way before it was seen. The program polls the position every
+        ' 250 ms; this test sees a turn's start late by as much as one of its own polls takes on a
+        ' busy machine.
+        Dim lengths As New Dictionary(Of String, Double) From {{"one.wav", 1}, {"two.wav", 2.4}}
         For turn As Integer = 1 To 2
             Assert.InRange((starts(turn + 1) - starts(turn)).TotalSeconds, lengths(turns(turn)) - 0.55, lengths(turns(turn)) + 0.5)
         Next
