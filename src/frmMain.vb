@@ -165,20 +165,31 @@ Public Class frmMain
     End Sub
 
     ' Displays the images to the screen. Should be used asynchronously.
+    ' The picture boxes are changed on the form's own thread, and the image they showed before is
+    ' disposed once they hold the next.
     Private Sub DrawImages()
         Dim img As Bitmap
+        Dim shown As Bitmap = Nothing
         If _images.Length = 0 Then Exit Sub
         While True
-            ' Show the images for the specified time
+            ' Show the images for the specified time; a file that is no image is passed over.
             For lngImage As Integer = 0 To _images.Length - 2
-                img = New Bitmap(_images(lngImage))
-                picMain.Image = img
-                Me.TopMost = True
+                Try
+                    img = New Bitmap(_images(lngImage))
+                Catch
+                    Continue For
+                End Try
+                Me.Invoke(New MethodInvoker(Sub()
+                                                picMain.Image = img
+                                                Me.TopMost = True
 
-                For lngForm As Integer = 0 To forms.Length - 1
-                    forms(lngForm).picMain.Image = img
-                    forms(lngForm).TopMost = True
-                Next
+                                                For lngForm As Integer = 0 To forms.Length - 1
+                                                    forms(lngForm).picMain.Image = img
+                                                    forms(lngForm).TopMost = True
+                                                Next
+                                            End Sub))
+                If shown IsNot Nothing Then shown.Dispose()
+                shown = img
 
                 ' Check to see if we need to display the images for the specified time, or the length of the GIF
                 If Path.GetExtension(_images(lngImage)).ToLower = ".gif" AndAlso _wholeGIF = True Then
@@ -188,19 +199,25 @@ Public Class frmMain
                 Else
                     Thread.Sleep(_imageInterval)
                 End If
-
-                img.Dispose()
             Next
 
-            ' Show the ad for a longer time and continue.
-            img = New Bitmap(_images(_images.Length - 1))
-            picMain.Image = img
-            For lngForm As Integer = 0 To forms.Length - 1
-                forms(lngForm).picMain.Image = img
-            Next
+            ' Show the ad for a longer time and continue; an ad that is no image leaves the screens
+            ' blank for its time.
+            Try
+                img = New Bitmap(_images(_images.Length - 1))
+            Catch
+                img = Nothing
+            End Try
+            Me.Invoke(New MethodInvoker(Sub()
+                                            picMain.Image = img
+                                            For lngForm As Integer = 0 To forms.Length - 1
+                                                forms(lngForm).picMain.Image = img
+                                            Next
+                                        End Sub))
+            If shown IsNot Nothing Then shown.Dispose()
+            shown = img
             ' The ad stays up for 15000 ms, regardless of _imageInterval or GIF length.
             Thread.Sleep(15000)
-            img.Dispose()
         End While
     End Sub
 

@@ -92,23 +92,36 @@ Public Class frmPreview
             Exit Sub
         End If
 
+        Dim shown As Bitmap = Nothing
         While True
             Dim i As Integer
             Dim bmp As Bitmap
 
             ' Every entry but the last shows for _imageInterval ms, and the last one (the ad)
             ' shows for 15000 ms. With 3 folder images at 5000 ms, one cycle takes 3*5000 + 15000
-            ' = 30000 ms.
+            ' = 30000 ms. A file that is no image is passed over; an ad that is no image leaves
+            ' the preview blank for its time. The picture box is changed on the form's own
+            ' thread, and the image it showed before is disposed once it holds the next.
             For i = 0 To _images.Length - 2
-                bmp = New Bitmap(_images(i))
-                picPreview.Image = bmp
+                Try
+                    bmp = New Bitmap(_images(i))
+                Catch
+                    Continue For
+                End Try
+                Me.Invoke(New MethodInvoker(Sub() picPreview.Image = bmp))
+                If shown IsNot Nothing Then shown.Dispose()
+                shown = bmp
                 Thread.Sleep(_imageInterval)
-                bmp.Dispose()
             Next
-            bmp = New Bitmap(_images(_images.Length - 1))
-            picPreview.Image = bmp
+            Try
+                bmp = New Bitmap(_images(_images.Length - 1))
+            Catch
+                bmp = Nothing
+            End Try
+            Me.Invoke(New MethodInvoker(Sub() picPreview.Image = bmp))
+            If shown IsNot Nothing Then shown.Dispose()
+            shown = bmp
             Thread.Sleep(15000)
-            bmp.Dispose()
         End While
     End Sub
 

@@ -69,6 +69,17 @@ Public Class ScreensaverTests
     End Sub
 
     <Fact>
+    Public Sub AFileThatIsNoImageIsPassedOverAndAMissingAdLeavesTheScreensBlank()
+        Saver.PutGif(Path.Combine(_saver.Images, "red.gif"), "red", 100)
+        Install.Put(_saver.Images, "notes.txt", 10)
+        File.Delete(Path.Combine(_saver.Folder, "TormeRixVer2Ad.gif"))
+        Dim shown As Process = _saver.Start("/s")
+        Assert.True(Desktop.Shows(MainOnly, Color.Red))
+        Assert.True(Desktop.Shows(MainOnly, Color.Black, 8))
+        Assert.False(shown.WaitForExit(1000))
+    End Sub
+
+    <Fact>
     Public Sub ASecondStartQuitsWhileOneRuns()
         Dim first As Process = StartShown()
         Dim second As Process = _saver.Start("/s")
@@ -134,6 +145,38 @@ Public Class ScreensaverTests
             Assert.Equal(1300, getGifTime.Invoke(form, {gif}))
             Assert.Equal(4321, getGifTime.Invoke(form, {png}))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ThePreviewChangesItsImageOnItsOwnThreadAndPaintsNoDisposedOne()
+        ' Run in this process, so that its picture box can be watched and repainted at any time.
+        Dim install As New Install
+        ' Each takes a while to read, while the one shown before stays up; there is no ad.
+        For Each colour In {"red", "blue"}
+            Desktop.Run("convert", "-size", "6000x6000", "xc:" & colour, Path.Combine(install.Images, colour & ".jpg"))
+        Next
+        Install.Put(install.Images, "notes.txt", 10)
+        WriteSystemRegValue(AppRegKey & "\Settings", "ImageInterval", "500")
+        Dim shown As New List(Of Image), offThread As Boolean, errors As New List(Of Exception)
+        Dim onError As New Threading.ThreadExceptionEventHandler(Sub(sender, e) errors.Add(e.Exception))
+        AddHandler Application.ThreadException, onError
+        Dim preview As New frmPreview
+        AddHandler preview.picPreview.Invalidated, Sub() offThread = offThread OrElse preview.picPreview.InvokeRequired
+        preview.Show()
+        Dim blankAfterBoth As Boolean = Desktop.WaitFor(Function()
+                                                            preview.picPreview.Refresh()
+                                                            If preview.picPreview.Image IsNot Nothing AndAlso Not shown.Contains(preview.picPreview.Image) Then shown.Add(preview.picPreview.Image)
+                                                            Return shown.Count = 2 AndAlso preview.picPreview.Image Is Nothing
+                                                        End Function, 20)
+        For Each thread In {"_imageThread", "_soundThread"}
+            CType(GetType(frmPreview).GetField(thread, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(preview), Threading.Thread).Abort()
+        Next
+        RemoveHandler Application.ThreadException, onError
+        preview.Dispose()
+        Assert.Equal(2, shown.Count)
+        Assert.True(blankAfterBoth)
+        Assert.False(offThread)
+        Assert.Empty(errors)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
