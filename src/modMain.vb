@@ -18,8 +18,7 @@ Module modMain
             If args IsNot Nothing AndAlso args.Length > 0 Then
                 ' Only the first two characters count, so "/c:1234" becomes "/c" and "/S" becomes
                 ' "/s". A one-character argument throws here.
-                Dim arg As String = args(0).ToLower().Substring(0, 2)
-                cmd = arg
+                cmd = args(0).ToLower().Substring(0, 2)
             End If
             ' The installer's part: the first start records the program's folder and its Images
             ' and Sounds folders as the settings that every switch reads.
@@ -74,8 +73,8 @@ Module modMain
         SetWindowLong(Form.Handle.ToInt32, GWL_STYLE, windowStyle)
         SetParent(Form.Handle.ToInt32, hWnd)
         SetWindowLong(Form.Handle.ToInt32, GWL_HWNDPARENT, hWnd)
-        ' SWP_NOZORDER makes the zero insert-after handle ignored; SWP_NOACTIVATE leaves focus
+        ' SWP_NOZORDER makes the HWND_TOP insert-after handle ignored; SWP_NOACTIVATE leaves focus
         ' where it was.
-        SetWindowPos(Form.Handle.ToInt32, 0, windowRect.left, 0, windowRect.right, windowRect.bottom, SWP_NOACTIVATE Or SWP_NOZORDER Or SWP_SHOWWINDOW)
+        SetWindowPos(Form.Handle.ToInt32, HWND_TOP, windowRect.left, 0, windowRect.right, windowRect.bottom, SWP_NOACTIVATE Or SWP_NOZORDER Or SWP_SHOWWINDOW)
     End Sub
 End Module
