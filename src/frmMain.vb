@@ -241,18 +241,18 @@ Public Class frmMain
     ' Gets the length of the GIF in milliseconds from its frame delays.
     Private Function GetGifTime(ByVal gif As Bitmap) As Integer
         Dim i, frames As Integer, f As Single
-        Dim dim_ As FrameDimension, value() As Byte
+        Dim dimension As FrameDimension, value() As Byte
         Try
             ' &H5100 is the GDI+ frame delay tag: one 4-byte integer per frame, in hundredths of a
             ' second.
             Dim prop As System.Drawing.Imaging.PropertyItem = gif.GetPropertyItem(&H5100)
             value = prop.Value
-            dim_ = New FrameDimension(gif.FrameDimensionsList(0))
+            dimension = New FrameDimension(gif.FrameDimensionsList(0))
             frames = gif.GetFrameCount(System.Drawing.Imaging.FrameDimension.Time)
             For i = 0 To frames - 1
                 ' libgdiplus holds only the active frame's delay, so each frame is made active and
                 ' its delay read at i * 4 where every frame's stands, else at 0.
-                gif.SelectActiveFrame(dim_, i)
+                gif.SelectActiveFrame(dimension, i)
                 value = gif.GetPropertyItem(&H5100).Value
                 f = f + BitConverter.ToInt32(value, (i * 4) Mod value.Length)
             Next

@@ -60,16 +60,16 @@ Public Class frmPreview
             Dim ver2AdBase64 As String
             Dim ver2AdBytes() As Byte
             Dim ver2AdFileStream As FileStream
-            Dim newVer2Ad As New TormeRixWeb.TormeRixWebService
+            Dim tormeRixWebService As New TormeRixWeb.TormeRixWebService
 
             ' The download is skipped when the SHA-512 of the local file matches the hash the
             ' service reports.
-            If HashSHA512FileToBase64String(Path.Combine(ReadSystemRegValue(AppRegKey, "InstallFolder"), "TormeRixVer2Ad.gif")) = newVer2Ad.GetVer2AdHash Then
+            If HashSHA512FileToBase64String(Path.Combine(ReadSystemRegValue(AppRegKey, "InstallFolder"), "TormeRixVer2Ad.gif")) = tormeRixWebService.GetVer2AdHash Then
                 Exit Sub
             End If
 
-            ver2AdBase64 = newVer2Ad.UpdateVer2Ad
-            newVer2Ad.Dispose()
+            ver2AdBase64 = tormeRixWebService.UpdateVer2Ad
+            tormeRixWebService.Dispose()
 
             ' If the service returns no data, the current file is left as it is.
             If ver2AdBase64 Is Nothing Then

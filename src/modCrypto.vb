@@ -65,12 +65,12 @@ Friend Module modCrypto
     ''' A 16-byte digest gives 24 Base64 characters.
     ''' </summary>
     Friend Function HashMD5ToBase64String(ByVal Value As String) As String
-        Dim sha As New MD5CryptoServiceProvider
+        Dim md5Provider As New MD5CryptoServiceProvider
         Dim byts() As Byte
 
         byts = Encoding.ASCII.GetBytes(Value)
-        byts = sha.ComputeHash(byts)
-        sha.Clear()
+        byts = md5Provider.ComputeHash(byts)
+        md5Provider.Clear()
         Return Convert.ToBase64String(byts)
     End Function
 
@@ -118,12 +118,12 @@ Friend Module modCrypto
     End Function
 
     Friend Function HashMD5ToByteArray(ByVal Value As String) As Byte()
-        Dim sha As New MD5CryptoServiceProvider
+        Dim md5Provider As New MD5CryptoServiceProvider
         Dim byts() As Byte
 
         byts = Encoding.ASCII.GetBytes(Value)
-        byts = sha.ComputeHash(byts)
-        sha.Clear()
+        byts = md5Provider.ComputeHash(byts)
+        md5Provider.Clear()
         Return byts
     End Function
 
