@@ -32,37 +32,31 @@ Module modRegistry
     End Property
     Friend Function WriteUserRegValue(ByVal sKey As String, ByVal sItem As String, ByVal sValue As String) As Boolean
         Dim userKey As RegistryKey
-        ' reg is never assigned; CurrentUser and LocalMachine are shared members, so reading them
-        ' through a Nothing variable still works.
-        Dim reg As Registry
         Try
             ' CreateSubKey opens the key or creates it, and the value is stored as a string.
-            userKey = reg.CurrentUser.CreateSubKey(sKey)
+            userKey = Registry.CurrentUser.CreateSubKey(sKey)
             userKey.SetValue(sItem, sValue)
         Catch
             Return False
         Finally
             If userKey IsNot Nothing Then userKey.Close()
             userKey = Nothing
-            reg = Nothing
         End Try
         Return True
     End Function
     Friend Function ReadUserRegValue(ByVal sKey As String, ByVal sItem As String) As String
         Dim userKey As RegistryKey
-        Dim reg As Registry
         Dim sVal As String
         Try
             ' A missing key leaves userKey Nothing, GetValue then throws and "" is returned; a
             ' missing value also ends as "", so callers cannot tell missing from empty.
-            userKey = reg.CurrentUser.OpenSubKey(sKey)
+            userKey = Registry.CurrentUser.OpenSubKey(sKey)
             sVal = Convert.ToString(userKey.GetValue(sItem))
         Catch
             Return ""
         Finally
             If userKey IsNot Nothing Then userKey.Close()
             userKey = Nothing
-            reg = Nothing
         End Try
         If sVal Is Nothing Then
             Return ""
@@ -71,34 +65,30 @@ Module modRegistry
     End Function
     Friend Function WriteSystemRegValue(ByVal sKey As String, ByVal sItem As String, ByVal sValue As String) As Boolean
         Dim systemKey As RegistryKey
-        Dim reg As Registry
         Try
             ' Writing under LocalMachine needs administrator rights; without them this returns
             ' False.
-            systemKey = reg.LocalMachine.CreateSubKey(sKey)
+            systemKey = Registry.LocalMachine.CreateSubKey(sKey)
             systemKey.SetValue(sItem, sValue)
         Catch
             Return False
         Finally
             If systemKey IsNot Nothing Then systemKey.Close()
             systemKey = Nothing
-            reg = Nothing
         End Try
         Return True
     End Function
     Friend Function ReadSystemRegValue(ByVal sKey As String, ByVal sItem As String) As String
         Dim systemKey As RegistryKey
-        Dim reg As Registry
         Dim sVal As String
         Try
-            systemKey = reg.LocalMachine.OpenSubKey(sKey)
+            systemKey = Registry.LocalMachine.OpenSubKey(sKey)
             sVal = Convert.ToString(systemKey.GetValue(sItem))
         Catch
             Return ""
         Finally
             If systemKey IsNot Nothing Then systemKey.Close()
             systemKey = Nothing
-            reg = Nothing
         End Try
         If sVal Is Nothing Then
             Return ""
@@ -107,55 +97,47 @@ Module modRegistry
     End Function
     Friend Function DeleteUserRegValue(ByVal sKey As String, ByVal sItem As String) As Boolean
         Dim key As RegistryKey
-        Dim reg As Registry
         Try
             ' Opened writable so the value can be deleted; a missing key or value throws and gives
             ' False.
-            key = reg.CurrentUser.OpenSubKey(sKey, True)
+            key = Registry.CurrentUser.OpenSubKey(sKey, True)
             key.DeleteValue(sItem)
         Catch
             Return False
         Finally
             key = Nothing
-            reg = Nothing
         End Try
         Return True
     End Function
     Friend Function DeleteSystemRegValue(ByVal sKey As String, ByVal sItem As String) As Boolean
         Dim key As RegistryKey
-        Dim reg As Registry
         Try
-            key = reg.LocalMachine.OpenSubKey(sKey, True)
+            key = Registry.LocalMachine.OpenSubKey(sKey, True)
             key.DeleteValue(sItem)
         Catch
             Return False
         Finally
             key = Nothing
-            reg = Nothing
         End Try
         Return True
     End Function
     Friend Function DeleteUserRegKey(ByVal sKey As String) As Boolean
-        Dim reg As Registry
         Try
             ' DeleteSubKey throws, and this returns False, when the key does not exist or still
             ' has subkeys.
-            reg.CurrentUser.DeleteSubKey(sKey)
+            Registry.CurrentUser.DeleteSubKey(sKey)
         Catch
             Return False
         Finally
-            reg = Nothing
         End Try
         Return True
     End Function
     Friend Function DeleteSystemRegKey(ByVal sKey As String) As Boolean
-        Dim reg As Registry
         Try
-            reg.LocalMachine.DeleteSubKey(sKey)
+            Registry.LocalMachine.DeleteSubKey(sKey)
         Catch
             Return False
         Finally
-            reg = Nothing
         End Try
         Return True
     End Function
