@@ -128,7 +128,6 @@ Module modRegistry
             Registry.CurrentUser.DeleteSubKey(sKey)
         Catch
             Return False
-        Finally
         End Try
         Return True
     End Function
@@ -137,7 +136,6 @@ Module modRegistry
             Registry.LocalMachine.DeleteSubKey(sKey)
         Catch
             Return False
-        Finally
         End Try
         Return True
     End Function
